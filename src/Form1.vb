@@ -235,13 +235,13 @@ overwrite_settings:
 
         If retVal = DialogResult.OK Then ' user pressed OK
             sIndex = FileDialog.FileName
+            ActivePath = Mid(sIndex, 1, InStrRev(sIndex, Path.DirectorySeparatorChar))
             Dim ext As String = Path.GetExtension(sIndex)
             If String.Compare(ext.ToUpper, ".IDX") = 0 Then
                 ReadVFS(sIndex)
                 VFSPath = ActivePath
             End If
 
-            ActivePath = Mid(sIndex, 1, InStrRev(sIndex, "\"))
             lblFile.Text = sIndex
         End If
     End Sub
@@ -257,6 +257,8 @@ overwrite_settings:
         For Each tst In TreeView1.Nodes
             tst.Nodes.Clear()
         Next tst
+        TreeView1.Nodes.Clear()
+        VFSFileData.Clear()
 
         Dim ss As String
         Dim ff As New FileStream(FileName, FileMode.Open)
@@ -413,7 +415,7 @@ overwrite_settings:
     ' File tree, Extract file
     Private Sub Extract_file(ByVal id As Integer)
         Dim lastslash As Integer = InStrRev(VFSFileData(id).Name, "\")
-        SaveDialog.FileName = Mid(VFSFileData(id).Name, lastslash + 1, Len(VFSFileData(id).Name) - lastslash)
+        SaveDialog.FileName = Mid(VFSFileData(id).Name, lastslash + 1, Len(VFSFileData(id).Name) - lastslash - 1)
 
         SaveDialog.InitialDirectory = ActivePath
         SaveDialog.Filter = "All files (*.*)|*.*"
@@ -422,7 +424,7 @@ overwrite_settings:
         If retVal = DialogResult.OK Then
             ProgressBar1.Value = 0
             Dim NewFile As String = SaveDialog.FileName
-            ActivePath = Mid(NewFile, 1, InStrRev(NewFile, "\"))
+            ActivePath = Mid(NewFile, 1, InStrRev(NewFile, Path.DirectorySeparatorChar))
             ProgressBar1.Maximum = VFSFileData(id).Size
             lblProgress.Text = "Extracting file."
             If Extract(NewFile, id) = True Then
@@ -480,7 +482,7 @@ overwrite_settings:
                     GoTo FailOne
                 End If
             Next
-            txtLog.Text = txtLog.Text & "- All files have been extracted to " & ActivePath
+            txtLog.Text = txtLog.Text & "- All files have been extracted to " & FileDir & vbNewLine
         End If
 
         Return
@@ -499,7 +501,7 @@ FailOne:
         End If
 
         Dim FolderName As String = TreeView1.SelectedNode.FullPath
-        FolderName = Mid(FolderName, 3, Len(FolderName) - 2)
+        FolderName = Mid(FolderName, 3, Len(FolderName) - 2) & "\"
 
         Dim i As Integer
         Dim LL As Integer = Len(FolderName)
@@ -607,7 +609,7 @@ FailOne:
             End If
         End If
 
-        VFSPath = Mid(VFSFile, 1, InStrRev(VFSFile, "\"))
+        VFSPath = Mid(VFSFile, 1, InStrRev(VFSFile, Path.DirectorySeparatorChar))
 
         If IO.File.Exists(NewFileDir) = True Then
             Kill(NewFileDir)
