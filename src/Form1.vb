@@ -253,10 +253,6 @@ overwrite_settings:
         ProgressBar1.Maximum = 1000000
         ProgressBar1.Value = 0
         Dim prog As Double
-        Dim tst As TreeNode
-        For Each tst In TreeView1.Nodes
-            tst.Nodes.Clear()
-        Next tst
         TreeView1.Nodes.Clear()
         VFSFileData.Clear()
 

@@ -5,6 +5,7 @@ Public Class Form1Tests
     Private ReadOnly Temp As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly Game As String = Path.Combine(Temp, "game")
     Private ReadOnly Out As String = Path.Combine(Temp, "out")
+    Private ReadOnly Settings As String = Path.Combine(Temp, "FileEditor", "settings.dat")
     Private ReadOnly LogFile As String = Path.Combine(Application.StartupPath, "VFS_log.txt")
     Private ReadOnly LogBefore As String = If(File.Exists(LogFile), File.ReadAllText(LogFile), Nothing)
 
@@ -134,7 +135,6 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub StartRestoresAndClosingWritesTheLastFolder()
-        Dim settings As String = Path.Combine(Temp, "FileEditor", "settings.dat")
         Dim f As Form1 = NewForm()
         Assert.Equal("C:\", Member(f, "ActivePath").GetValue(f))
         f.Close()
@@ -198,7 +198,7 @@ Public Class Form1Tests
         Assert.Equal({"Save as.."}, Answering(AddressOf f.MenuItem1.PerformClick, Path.Combine(Out, "d.dat")))
         Assert.Equal(Packed("MAP\d.dat"), File.ReadAllBytes(Path.Combine(Out, "d.dat")))
         f.Close() ' the last folder saved to is remembered
-        Assert.Equal(Out & Path.DirectorySeparatorChar, File.ReadAllLines(Path.Combine(Temp, "FileEditor", "settings.dat"))(0))
+        Assert.Equal(Out & Path.DirectorySeparatorChar, File.ReadAllLines(Settings)(0))
     End Sub
 
     <Fact>
@@ -246,7 +246,7 @@ Public Class Form1Tests
         Dim f As Form1 = Loaded()
         Dim log As String = f.txtLog.Text
         f.ExitTool.PerformClick()
-        Assert.Equal(Game & Path.DirectorySeparatorChar, File.ReadAllLines(Path.Combine(Temp, "FileEditor", "settings.dat"))(0))
+        Assert.Equal(Game & Path.DirectorySeparatorChar, File.ReadAllLines(Settings)(0))
         Assert.EndsWith(vbCrLf & log, File.ReadAllText(LogFile))
         Assert.True(f.IsDisposed)
     End Sub
