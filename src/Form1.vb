@@ -257,7 +257,7 @@ overwrite_settings:
         VFSFileData.Clear()
 
         Dim ss As String
-        Dim ff As New FileStream(FileName, FileMode.Open)
+        Dim ff As New FileStream(FileName, FileMode.Open, FileAccess.Read)
         Dim fsr As New BinaryReader(ff)
 
 
@@ -287,13 +287,14 @@ overwrite_settings:
                 VFSDataArray(j).Offset = fsr.ReadInt32 ' offset of directory
             Next j
 
-            prog2 = 1000000 / ss
+            prog2 = 1000000 \ ss
             lblProgress.Text = "Loading files."
             ' READ list of files, from each VFS
             For j = 0 To ss - 1 ' for every vfs file
                 ff.Seek(VFSDataArray(j).Offset, SeekOrigin.Begin) ' go to the files directory
                 VFSDataArray(j).Files = fsr.ReadInt32
                 TotalFiles = TotalFiles + VFSDataArray(j).Files 'read the # of files in this file
+                prog = Int(prog2 / VFSDataArray(j).Files)
                 fsr.ReadInt32()
                 fsr.ReadInt32() ' the total size of the files
 
@@ -351,11 +352,11 @@ overwrite_settings:
             TreeView1.Nodes.Item(0).Expand()
             Return
         Catch exc As AccessViolationException
-            txtLog.Text = "Could not load index file." & vbNewLine
+            txtLog.Text = txtLog.Text & "Could not load index file." & vbNewLine
             MsgBox(exc.ToString)
         Catch ex As Exception
-            txtLog.Text = "Could not load index file." & vbNewLine
-            txtLog.Text = ex.ToString & vbNewLine
+            txtLog.Text = txtLog.Text & "Could not load index file." & vbNewLine
+            txtLog.Text = txtLog.Text & ex.ToString & vbNewLine
 
         End Try
 
@@ -615,7 +616,12 @@ FailOne:
 
         ff = New FileStream(VFSFile, FileMode.Open, IO.FileAccess.Read)
 
-        nff = New FileStream(NewFileDir, FileMode.CreateNew)
+        Try
+            nff = New FileStream(NewFileDir, FileMode.CreateNew)
+        Catch ex As Exception
+            ff.Close()
+            Return False
+        End Try
 
         Dim thesize As Integer = VFSFileData(id).Size
         Dim buff() As Byte

@@ -156,8 +156,10 @@ Public Class Form1Tests
         Assert.Equal("\", f.TreeView1.Nodes.Cast(Of TreeNode)().Single().Text)
         Assert.Equal(9, f.TreeView1.GetNodeCount(True)) ' \, 3DDATA, NPC, a, NPC2, b, MAP, c, d
 
-        ' a second load shows only that index
-        Answering(AddressOf f.LoadFile.PerformClick, Path.Combine(Game, "data.idx"))
+        ' a second load, while another program reads the index, shows only that index
+        Using reader As New FileStream(Path.Combine(Game, "data.idx"), FileMode.Open, FileAccess.Read, FileShare.Read)
+            Answering(AddressOf f.LoadFile.PerformClick, Path.Combine(Game, "data.idx"))
+        End Using
         Assert.Equal("4 Files loaded.", f.lblProgress.Text)
         Assert.Equal(9, f.TreeView1.GetNodeCount(True))
 
