@@ -139,12 +139,12 @@ Public Class Form1Tests
         Assert.Equal("C:\", Member(f, "ActivePath").GetValue(f))
         f.Close()
 
-        File.WriteAllText(settings, Temp & vbCrLf)
+        File.WriteAllText(Settings, Temp & vbCrLf)
         f = NewForm()
         Assert.Equal(Temp, Member(f, "ActivePath").GetValue(f))
-        File.Delete(settings)
+        File.Delete(Settings)
         f.Close()
-        Assert.Equal(Temp, File.ReadAllLines(settings)(0))
+        Assert.Equal(Temp, File.ReadAllLines(Settings)(0))
     End Sub
 
     <Fact>
