@@ -587,8 +587,7 @@ FailOne:
     End Function
 
     ' Extract procedure
-    Private Function Extract(ByVal NewFileDir As Object, ByVal id As Object) As Boolean
-        Dim NewFile As String
+    Private Function Extract(ByVal NewFile As String, ByVal id As Integer) As Boolean
         If IO.File.Exists(VFSPath & VFSFileData(id).VFS) = True Then
             VFSFile = VFSPath & VFSFileData(id).VFS
         Else
@@ -608,8 +607,8 @@ FailOne:
 
         VFSPath = Mid(VFSFile, 1, InStrRev(VFSFile, Path.DirectorySeparatorChar))
 
-        If IO.File.Exists(NewFileDir) = True Then
-            Kill(NewFileDir)
+        If IO.File.Exists(NewFile) = True Then
+            Kill(NewFile)
         End If
 
         Dim ff, nff As FileStream
@@ -617,7 +616,7 @@ FailOne:
         ff = New FileStream(VFSFile, FileMode.Open, IO.FileAccess.Read)
 
         Try
-            nff = New FileStream(NewFileDir, FileMode.CreateNew)
+            nff = New FileStream(NewFile, FileMode.CreateNew)
         Catch ex As Exception
             ff.Close()
             Return False
