@@ -256,41 +256,39 @@ overwrite_settings:
         TreeView1.Nodes.Clear()
         VFSFileData.Clear()
 
-        Dim ss As String
+        Dim VFSCount As Integer
         Dim ff As New FileStream(FileName, FileMode.Open, FileAccess.Read)
         Dim fsr As New BinaryReader(ff)
 
 
-        Dim substrs(1, 1) As String
         Dim VFSDataArray(1) As VFSDat
 
         ff.Seek(8, SeekOrigin.Current)
-        ss = fsr.ReadInt32
+        VFSCount = fsr.ReadInt32
 
-        ReDim VFSDataArray(ss)
+        ReDim VFSDataArray(VFSCount)
 
         ' READ vfs size and location
         Dim j As Integer
         Dim f As Integer
-        Dim dadd As Integer
+        Dim NameLength As Integer
         Dim prog2 As Integer
         Dim TotalSize As Long
         Dim TotalFiles As Long
         Dim TotalUsedSize As Long
-        Dim TotalUsedFiles As Long
 
         Try
-            For j = 0 To ss - 1 ' for every vfs file
-                dadd = fsr.ReadInt16
-                VFSDataArray(j).Name = ReadStr(fsr, dadd, UTF)
+            For j = 0 To VFSCount - 1 ' for every vfs file
+                NameLength = fsr.ReadInt16
+                VFSDataArray(j).Name = ReadStr(fsr, NameLength, UTF)
                 VFSDataArray(j).Name = Mid(VFSDataArray(j).Name, 1, Len(VFSDataArray(j).Name) - 1)
                 VFSDataArray(j).Offset = fsr.ReadInt32 ' offset of directory
             Next j
 
-            prog2 = 1000000 \ ss
+            prog2 = ProgressBar1.Maximum \ VFSCount
             lblProgress.Text = "Loading files."
             ' READ list of files, from each VFS
-            For j = 0 To ss - 1 ' for every vfs file
+            For j = 0 To VFSCount - 1 ' for every vfs file
                 ff.Seek(VFSDataArray(j).Offset, SeekOrigin.Begin) ' go to the files directory
                 VFSDataArray(j).Files = fsr.ReadInt32
                 TotalFiles = TotalFiles + VFSDataArray(j).Files 'read the # of files in this file
@@ -301,8 +299,8 @@ overwrite_settings:
                 For f = 1 To VFSDataArray(j).Files ' for each file...
                     Dim File As New File
 
-                    dadd = fsr.ReadInt16
-                    File.Name = ReadStr(fsr, dadd, UTF) ' read the filename and the offset
+                    NameLength = fsr.ReadInt16
+                    File.Name = ReadStr(fsr, NameLength, UTF) ' read the filename and the offset
                     File.Offset = fsr.ReadInt32
 
                     File.Size = fsr.ReadInt32
@@ -333,7 +331,7 @@ overwrite_settings:
             lblProgress.Text = "Creating file tree."
             Application.DoEvents()
 
-            prog = Int(1000000 / VFSFileData.Count)
+            prog = Int(ProgressBar1.Maximum / VFSFileData.Count)
             For j = 0 To VFSFileData.Count - 1 ' for every file in the list
                 AddNode(VFSFileData(j).Name, j) ' add to the file tree
                 ProgressBar1.Value += prog
