@@ -189,38 +189,37 @@ overwrite_settings:
         Dim bytes As Byte() = Reader.ReadBytes(Length)
         ReDim chars(UBound(bytes))
         Decode.GetChars(bytes, 0, bytes.Length, chars, 0)
-        Dim value As String = New String(chars)
-        Return value
+        Return New String(chars)
     End Function
 
-    Private Function WriteStr(ByVal lal As BinaryWriter, ByVal thestring As String) As String
+    Private Function WriteStr(ByVal Writer As BinaryWriter, ByVal thestring As String) As String
         Dim i As Integer
-        Dim sloot As Integer
-        sloot = Len(thestring)
+        Dim Length As Integer
+        Length = Len(thestring)
 
-        lal.BaseStream.WriteByte(CByte(sloot))
-        For i = 0 To sloot - 1
+        Writer.BaseStream.WriteByte(CByte(Length))
+        For i = 0 To Length - 1
 
-            lal.BaseStream.WriteByte(CByte(Asc(thestring.Chars(i))))
+            Writer.BaseStream.WriteByte(CByte(Asc(thestring.Chars(i))))
 
         Next i
-        lal.Flush()
+        Writer.Flush()
 
         Return 1
     End Function
 
-    Private Sub WriteRaw(ByVal lal As BinaryWriter, ByVal thestring As String)
+    Private Sub WriteRaw(ByVal Writer As BinaryWriter, ByVal thestring As String)
         Dim i As Integer
-        Dim sloot As Integer
-        sloot = Len(thestring)
+        Dim Length As Integer
+        Length = Len(thestring)
 
 
-        For i = 0 To sloot - 1
+        For i = 0 To Length - 1
 
-            lal.BaseStream.WriteByte(CByte(Asc(thestring.Chars(i))))
+            Writer.BaseStream.WriteByte(CByte(Asc(thestring.Chars(i))))
 
         Next i
-        lal.Flush()
+        Writer.Flush()
 
     End Sub
 
