@@ -20,14 +20,14 @@ Public Class Form1Tests
         If LogBefore Is Nothing Then File.Delete(LogFile) Else File.WriteAllText(LogFile, LogBefore)
     End Sub
 
-    Private Shared Function Member(ByVal f As Form1, ByVal name As String) As Reflection.FieldInfo
+    Private Shared Function Member(ByVal name As String) As Reflection.FieldInfo
         Return GetType(Form1).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
     End Function
 
     ' A Form1 whose settings live in the temporary folder, shown as at start
     Private Function NewForm() As Form1
         Dim f As New Form1
-        Member(f, "AppData").SetValue(f, Temp)
+        Member("AppData").SetValue(f, Temp)
         f.Show()
         Application.DoEvents()
         Return f
@@ -120,7 +120,7 @@ Public Class Form1Tests
         Dim index As String = WriteIndex(Game, "data.vfs|3DDATA\NPC\a.dat", "data.vfs|3DDATA\NPC2\b.dat",
                                          "data.vfs|3DDATA\old.dat|deleted", "map.vfs|MAP\c.dat", "map.vfs|MAP\d.dat")
         Dim f As Form1 = NewForm()
-        Member(f, "ActivePath").SetValue(f, Temp)
+        Member("ActivePath").SetValue(f, Temp)
         Answering(AddressOf f.LoadFile.PerformClick, index)
         Return f
     End Function
@@ -136,12 +136,12 @@ Public Class Form1Tests
     <Fact>
     Public Sub StartRestoresAndClosingWritesTheLastFolder()
         Dim f As Form1 = NewForm()
-        Assert.Equal("C:\", Member(f, "ActivePath").GetValue(f))
+        Assert.Equal("C:\", Member("ActivePath").GetValue(f))
         f.Close()
 
         File.WriteAllText(Settings, Temp & vbCrLf)
         f = NewForm()
-        Assert.Equal(Temp, Member(f, "ActivePath").GetValue(f))
+        Assert.Equal(Temp, Member("ActivePath").GetValue(f))
         File.Delete(Settings)
         f.Close()
         Assert.Equal(Temp, File.ReadAllLines(Settings)(0))
@@ -206,7 +206,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub ExtractFolderWritesOnlyThatFolder()
         Dim f As Form1 = Loaded()
-        Member(f, "ActivePath").SetValue(f, Out)
+        Member("ActivePath").SetValue(f, Out)
         f.TreeView1.SelectedNode = Find(f, "3DDATA\NPC")
         Answering(AddressOf f.MenuItem2.PerformClick, "")
         Extracted(Out, "3DDATA\NPC\a.dat")
@@ -218,7 +218,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub ExtractAllWritesEveryUsedFileAndRefusesANameOutside()
         Dim f As Form1 = Loaded()
-        Member(f, "ActivePath").SetValue(f, Out)
+        Member("ActivePath").SetValue(f, Out)
         f.TreeView1.SelectedNode = f.TreeView1.Nodes(0)
         Answering(AddressOf f.MenuItem2.PerformClick, "")
         For Each name In {"3DDATA\NPC\a.dat", "3DDATA\NPC2\b.dat", "MAP\c.dat", "MAP\d.dat"}
